@@ -1,0 +1,4 @@
+Partial Public Class User
+    Inherits System.Web.UI.Page
+
+End Class
