@@ -3,7 +3,7 @@ Imports System
 Imports System.Web
 Imports System.Web.UI
 Imports System.Web.UI.WebControls
-Imports JalveLor.Web.UploadCenter
+Imports GHDiamond.Web.UploadCenter
 
 Partial Public Class _Default
     Inherits Page

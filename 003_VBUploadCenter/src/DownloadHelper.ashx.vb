@@ -2,7 +2,7 @@ Imports Microsoft.VisualBasic
 Imports System
 Imports System.Web
 Imports System.Web.Services
-Imports JalveLor.Web.UploadCenter
+Imports GHDiamond.Web.UploadCenter
 
 Public Class DownloadHelper
     Implements System.Web.IHttpHandler
