@@ -3,9 +3,9 @@
 # request to fastcgi-mono-server4, which runs the site in PART/src. Runs until stopped.
 set -e
 usage="usage: ./start.sh 001_UploadCenter|002_CSUploadCenter|003_VBUploadCenter PORT"
-part=${1:?$usage}; port=${2:?$usage}
+part=${1%/}; port=${2:?$usage}
 cd "$(dirname "$0")"
-site=$PWD/${part%/}/src
+site=$PWD/$part/src
 [ -f "$site/web.config" ] || { echo "$usage" >&2; exit 2; }
 run=$(mktemp -d)
 trap 'kill $(jobs -p) 2>/dev/null; rm -rf "$run"' EXIT
@@ -26,6 +26,11 @@ http {
 }
 CONF
 export MONO_IOMAP=all
+if [ "$part" = 001_UploadCenter ]; then
+  # 001's database: the SQL Server stand-in, at the port that web.config's connection string names.
+  mkdir -p "$site/App_Data"
+  dotnet stubs/SqlServer/bin/Debug/net10.0/SqlServer.dll "$(grep -o '127.0.0.1,[0-9]*' "$site/web.config" | cut -d, -f2)" "$site/App_Data/Database.txt" &
+fi
 fastcgi-mono-server4 /applications=/:"$site" /socket=tcp:127.0.0.1:$((port + 10000)) > "$run/mono.log" 2>&1 &
 nginx -c "$run/nginx.conf" &
 echo "$part listens on http://127.0.0.1:$port/"

@@ -19,22 +19,28 @@ Public Class Browser
         Return [Get](url).Content.ReadAsStringAsync().Result
     End Function
 
+    ' A field's value that stands for the captcha's code shown on the page.
+    Public Shared ReadOnly Captcha As New Object
+
     ' fields: pairs of a control's ID (as in the designer file) and its value; a Byte() value is a file.
     Public Function Post(ByVal url As String, ByVal button As String, ParamArray fields As Object()) As HttpResponseMessage
         Dim page = Text(url)
-        Dim form As New MultipartFormDataContent()
+        Dim values As New Dictionary(Of String, Object)
         For Each m As Match In Regex.Matches(page, "type=""hidden"" name=""([^""]+)"" id=""[^""]*"" value=""([^""]*)""")
-            form.Add(New StringContent(WebUtility.HtmlDecode(m.Groups(2).Value)), m.Groups(1).Value)
+            values(m.Groups(1).Value) = WebUtility.HtmlDecode(m.Groups(2).Value)
         Next
         For i = 0 To fields.Length - 1 Step 2
-            Dim name = FullName(page, CStr(fields(i)))
-            If TypeOf fields(i + 1) Is Byte() Then
-                form.Add(New ByteArrayContent(CType(fields(i + 1), Byte())), name, "up.txt")
+            values(FullName(page, CStr(fields(i)))) = If(fields(i + 1) Is Captcha, Regex.Match(page, "f_Captcha"">(\w+)<").Groups(1).Value, fields(i + 1))
+        Next
+        If button IsNot Nothing Then values(FullName(page, button)) = button
+        Dim form As New MultipartFormDataContent()
+        For Each field In values
+            If TypeOf field.Value Is Byte() Then
+                form.Add(New ByteArrayContent(CType(field.Value, Byte())), field.Key, "up.txt")
             Else
-                form.Add(New StringContent(CStr(fields(i + 1))), name)
+                form.Add(New StringContent(CStr(field.Value)), field.Key)
             End If
         Next
-        form.Add(New StringContent(button), FullName(page, button))
         Return Http.PostAsync(url, form).Result
     End Function
 
