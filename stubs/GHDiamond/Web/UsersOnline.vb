@@ -19,8 +19,7 @@ Namespace Web.UsersOnline
         ' The user of this request.
         Public Shared ReadOnly Property Current As IUser
             Get
-                Dim context = HttpContext.Current
-                Return If(context Is Nothing, Nothing, TryCast(context.Items(GetType(IUser)), IUser))
+                Return TryCast(HttpContext.Current.Items(GetType(IUser)), IUser)
             End Get
         End Property
 
@@ -149,12 +148,12 @@ Namespace Web.UsersOnline
         ' Checks a login: the member's ID_User, 0 where refused; Username becomes the stored name.
         Public Delegate Function LoginCheck(ByRef Username As String, ByVal Password As String) As Integer
 
-        Public Shared CreateUser As Func(Of Integer, String, Long, UserFlags, IUser) = Function(id, name, key, flags) New User(id, name, key, flags)
+        Public Shared CreateUser As Func(Of Integer, String, Long, UserFlags, IUser)
         Public Shared CheckLogin As LoginCheck
         Public Shared ReadOnly UsersCollection As New UsersCollection
 
         Public Shared Sub Login(ByVal Username As String, ByVal Password As String, ByVal Save As Boolean)
-            Dim ID_User = If(CheckLogin Is Nothing, 0, CheckLogin(Username, Password))
+            Dim ID_User = CheckLogin(Username, Password)
             If ID_User > 0 Then Enter(HttpContext.Current, ID_User, Username, If(Save, UserFlags.Persistent, UserFlags.None))
         End Sub
 
