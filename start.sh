@@ -25,7 +25,6 @@ http {
   }
 }
 CONF
-export MONO_IOMAP=all
 if [ "$part" = 001_UploadCenter ]; then
   # 001's database: the SQL Server stand-in, at the port that web.config's connection string names.
   mkdir -p "$site/App_Data"
