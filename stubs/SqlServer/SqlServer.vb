@@ -43,10 +43,10 @@ Module SqlServer
                             reply.Write(New Byte() {0, 0, 11, 0, 6, 1, 0, 17, 0, 1, &HFF, 15, 0, 7, &HD0, 0, 0, 2})
                         Case &H10 ' LOGIN7: anyone may log in.
                             Dim asked = BitConverter.ToInt32(message, 8)
-                            EnvChange(reply, 1, Tokens("UploadCenter"), Tokens("master"))
-                            EnvChange(reply, 7, Collation, {})
-                            EnvChange(reply, 4, Tokens(asked.ToString()), Tokens(packetSize.ToString()))
-                            Dim name = Tokens("SQL Server stand-in")
+                            EnvChange(reply, 1, BVarChar("UploadCenter"), BVarChar("master"))
+                            EnvChange(reply, 7, New Byte() {5}.Concat(Collation).ToArray(), {0})
+                            EnvChange(reply, 4, BVarChar(asked.ToString()), BVarChar(packetSize.ToString()))
+                            Dim name = BVarChar("SQL Server stand-in")
                             reply.Write(CByte(&HAD))
                             reply.Write(CUShort(9 + name.Length))
                             reply.Write(New Byte() {1, &H74, 0, 0, 4})
@@ -107,13 +107,12 @@ Module SqlServer
     End Sub
 
     ' A B_VARCHAR: its length in characters, then UTF-16.
-    Private Function Tokens(ByVal s As String) As Byte()
+    Private Function BVarChar(ByVal s As String) As Byte()
         Return New Byte() {CByte(s.Length)}.Concat(Encoding.Unicode.GetBytes(s)).ToArray()
     End Function
 
     Private Sub EnvChange(ByVal reply As BinaryWriter, ByVal type As Byte, ByVal newValue As Byte(), ByVal oldValue As Byte())
         reply.Write(CByte(&HE3))
-        If type = 7 Then newValue = New Byte() {5}.Concat(newValue).ToArray() : oldValue = {0}
         reply.Write(CUShort(1 + newValue.Length + oldValue.Length))
         reply.Write(type)
         reply.Write(newValue)
@@ -150,7 +149,7 @@ Module SqlServer
         End SyncLock
         If rows Is Nothing Then
             Dim text = String.Format("Could not find stored procedure '{0}'.", procedure)
-            Dim server = Tokens("SqlServer")
+            Dim server = BVarChar("SqlServer")
             reply.Write(CByte(&HAA))
             reply.Write(CUShort(4 + 1 + 1 + 2 + text.Length * 2 + server.Length + 1 + 4))
             reply.Write(2812)
@@ -175,7 +174,7 @@ Module SqlServer
                     Case "varbinary" : reply.Write(CByte(&HA5)) : reply.Write(CUShort(8000))
                     Case Else : reply.Write(CByte(&H26)) : reply.Write(Size(type))
                 End Select
-                reply.Write(Tokens(column.Split(" "c)(0)))
+                reply.Write(BVarChar(column.Split(" "c)(0)))
             Next
             For Each row In rows
                 reply.Write(CByte(&HD1))
