@@ -30,7 +30,7 @@ if [ "$part" = 001_UploadCenter ]; then
   mkdir -p "$site/App_Data"
   dotnet stubs/SqlServer/bin/Debug/net10.0/SqlServer.dll "$(grep -o '127.0.0.1,[0-9]*' "$site/web.config" | cut -d, -f2)" "$site/App_Data/Database.txt" &
 fi
-fastcgi-mono-server4 /applications=/:"$site" /socket=tcp:127.0.0.1:$((port + 10000)) > "$run/mono.log" 2>&1 &
+MONO_TRACE_LISTENER=Console.Error fastcgi-mono-server4 /applications=/:"$site" /socket=tcp:127.0.0.1:$((port + 10000)) > "$run/mono.log" &
 nginx -c "$run/nginx.conf" &
 echo "$part listens on http://127.0.0.1:$port/"
 wait -n

@@ -63,7 +63,7 @@ Public NotInheritable Class DownloadHttpHandler
         If (StreamIndex <= 0) Then
             Using ua As FileOnlinePasswordsAdapter = New FileOnlinePasswordsAdapter()
                 Using r As IDataReader = ua.Select(ID_FileOnlinePassword)
-                    If (r Is Nothing) Then
+                    If (r Is Nothing OrElse CLng(r("ID_File")) <> ID_File) Then
                         OnRedirect(context, ID_File, Password)
                         Return
                     End If

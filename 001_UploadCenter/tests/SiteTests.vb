@@ -66,6 +66,10 @@ Public Class SiteTests
         Assert.Contains("expires=", String.Join(";", res.Headers.GetValues("Set-Cookie")).ToLower())
         Assert.Contains("Username: " & Name, b.Text("Default.aspx"))
         Assert.EndsWith("Default.aspx", b.Get("Login.aspx").Headers.Location.OriginalString)
+        ' A name beyond code page 1252 is looked up as it was stored.
+        Dim greek As New Browser(Site)
+        Register(greek, "Ω" & Name, "pw1", "", Browser.Captcha)
+        Assert.EndsWith("Default.aspx", greek.Post("Login.aspx", "btnOK", "f_Username", "Ω" & Name, "f_Password", "pw1").Headers.Location?.OriginalString)
     End Sub
 
     <Fact>
@@ -116,5 +120,8 @@ Public Class SiteTests
         Assert.Equal("/", visitor.Get("Download.aspx?id=x").Headers.Location.OriginalString)
         Assert.Equal("Error!", visitor.Text(wrongP1.Replace("Download.aspx", "Download.ashx")))
         Assert.EndsWith(link, visitor.Get(link.Replace("Download.aspx", "Download.ashx") & "&p2=0x1").Headers.Location.OriginalString)
+        ' A p2 given for another file leads to this file's captcha too.
+        Dim other = visitor.Post(Upload(), "btnOK", "f_CaptchaValue", Browser.Captcha).Headers.Location.OriginalString
+        Assert.EndsWith(link, visitor.Get(link.Replace("Download.aspx", "Download.ashx") & Regex.Match(other, "&p2=.*").Value).Headers.Location?.OriginalString)
     End Sub
 End Class

@@ -63,6 +63,7 @@ Namespace DAL
 
 #Region "D. Exception Handler"
         Public Sub OnException(ByVal ex As Exception)
+            Diagnostics.Trace.TraceError(ex.ToString())
         End Sub
 #End Region
 

@@ -75,7 +75,7 @@ Namespace DAL
                     cmd.CommandType = CommandType.StoredProcedure
                     With cmd.Parameters
                         .Add("@ID_User", SqlDbType.Int).Value = ID_User
-                        .Add("@Username", SqlDbType.VarChar).Value = Helper.ToParameterValue(Username)
+                        .Add("@Username", SqlDbType.NVarChar).Value = Helper.ToParameterValue(Username)
                     End With
                     ConnectionOpen()
                     Dim r As SqlDataReader
