@@ -22,7 +22,7 @@ Partial Public Class Download
             m_ID_File = CLng(value)
         End If
         value = StringHelper.TryParseUInt64(params("p1"))
-        If (value <= 32767) Then
+        If (value <= Int16.MaxValue) Then
             m_Password = CShort(value)
         End If
 

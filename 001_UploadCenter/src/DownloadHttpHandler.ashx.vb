@@ -22,7 +22,7 @@ Public NotInheritable Class DownloadHttpHandler
 
         Dim Password As Int16 = 0
         value = StringHelper.TryParseUInt64(q("p1"))
-        If (value <= 32767) Then
+        If (value <= Int16.MaxValue) Then
             Password = CShort(value)
         End If
 
