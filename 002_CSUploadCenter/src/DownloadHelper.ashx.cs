@@ -12,13 +12,11 @@ namespace CSUploadCenter
         public void ProcessRequest(HttpContext context)
         {
             long id;
-            bool flag = long.TryParse(context.Request.QueryString["id"], out id) && id > 0;
-            if(!flag)
+            if (!long.TryParse(context.Request.QueryString["id"], out id) || id <= 0)
                 return;
 
             Result res = Manager.DefaultManager.Download(new FileInfo(id, 0), false, context);
-            flag = res != Result.Success;
-            if (!flag)
+            if (res == Result.Success)
                 return;
             context.Response.ContentType = "text/plain";
             context.Response.Write("Error!");
