@@ -29,7 +29,7 @@ Public Class SiteTests
 
     ' An admin's upload: the link to the new file in the file list.
     Private Function Upload() As String
-        Dim page = Member("User,Admin").Post("Default.2.aspx", "btnUpload", "FileUpload1", Bytes).Content.ReadAsStringAsync().Result
+        Dim page = Member("User,Admin").Post("Upload.aspx", "btnUpload", "FileUpload1", Bytes).Content.ReadAsStringAsync().Result
         Dim number = CLng(Regex.Match(Regex.Match(page, "<input[^>]*txtID""[^>]*>").Value, "value=""(\d+)""").Groups(1).Value)
         Dim link = Regex.Match(New Browser(Site).Text("Default.aspx"), "href='(Download.aspx\?id=0x" & number.ToString("X") & "&amp;p1=0x[0-9A-F]+)'>up.txt<")
         Assert.True(link.Success)
@@ -95,8 +95,8 @@ Public Class SiteTests
 
     <Fact>
     Public Sub UploadPageSendsGuestsAndNonAdminsHome()
-        Assert.Equal("/", New Browser(Site).Get("Default.2.aspx").Headers.Location.OriginalString)
-        Assert.Equal("/", Member().Get("Default.2.aspx").Headers.Location.OriginalString)
+        Assert.Equal("/", New Browser(Site).Get("Upload.aspx").Headers.Location.OriginalString)
+        Assert.Equal("/", Member().Get("Upload.aspx").Headers.Location.OriginalString)
     End Sub
 
     <Fact>
